@@ -349,6 +349,11 @@ Friend Class frmMain
 	End Function
 
 	Private Sub lblOrginal_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblOrginal.Click
-		Process.Start("http://www.bluefinlabs.example")
+		' Mono cannot open a URL through shell-execute on Unix, so the desktop's opener is run there.
+		If Environment.OSVersion.Platform = PlatformID.Unix Then
+			Process.Start("xdg-open", "http://www.bluefinlabs.example")
+		Else
+			Process.Start("http://www.bluefinlabs.example")
+		End If
 	End Sub
 End Class
