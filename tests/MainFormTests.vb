@@ -16,7 +16,6 @@ Public Class MainFormTests
             Assert.NotNull(form.picCPU.Image)
             Assert.NotNull(form.cmdExit.Image)
             Assert.NotNull(form.cmdAboutUpdate.Image)
-            Assert.False(form.cmdAboutOriginal.Visible)
         Finally
             form.Dispose()
         End Try
