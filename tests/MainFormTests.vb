@@ -69,7 +69,8 @@ Public Class MainFormTests
             Assert.Equal(MeterHeight(free), form.mtrFreeRam.Height)
             Assert.Equal(MeterHeight(usedPage), form.mtrUsedPage.Height)
             Dim total = Bytes(form.txtTotalPage.Text)
-            Assert.InRange(usedPage, (total - Bytes(form.txtAvailPage.Text)) / total * 100 - 2, (total - Bytes(form.txtAvailPage.Text)) / total * 100 + 2)
+            Dim pageUsed = (total - Bytes(form.txtAvailPage.Text)) / total * 100
+            Assert.InRange(usedPage, pageUsed - 2, pageUsed + 2)
         Finally
             form.Dispose()
         End Try
