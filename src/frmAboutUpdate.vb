@@ -170,7 +170,9 @@ Public Class frmAboutUpdate
                 objRegKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\" & strFrameKey)
                 ' A missing key or value yields Nothing, which throws here, and the catch returns
                 ' an empty string.
-                strFrameSP = objRegKey.GetValue("SP").ToString
+                Using objRegKey
+                    strFrameSP = objRegKey.GetValue("SP").ToString
+                End Using
                 If strFrameSP <> "0" Then
                     Return strFrameSP
                 Else
@@ -199,7 +201,9 @@ Public Class frmAboutUpdate
                 Case "Win32NT"
                     'Windows NT, Windows 2000, or XP
                     objRegKey = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows NT\CurrentVersion", False)
-                    Return objRegKey.GetValue("RegisteredOrganization").ToString
+                    Using objRegKey
+                        Return objRegKey.GetValue("RegisteredOrganization").ToString
+                    End Using
 
                 Case Else
                     Return "Unknown"
@@ -221,7 +225,9 @@ Public Class frmAboutUpdate
                 Case "Win32NT"
                     'Windows NT, Windows 2000, or XP
                     objRegKey = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows NT\CurrentVersion", False)
-                    Return objRegKey.GetValue("RegisteredOwner").ToString
+                    Using objRegKey
+                        Return objRegKey.GetValue("RegisteredOwner").ToString
+                    End Using
 
                 Case Else
                     Return "Unknown"
@@ -239,7 +245,7 @@ Public Class frmAboutUpdate
         Dim dblHours As Int32
         Dim dblMinutes As Int32
         Dim dblSeconds As Int32
-        Dim dblUptime As Int32
+        Dim dblUptime As Int64
         Dim days As String = ""
         Dim Hours As String = ""
         Dim minutes As String = ""
@@ -247,7 +253,9 @@ Public Class frmAboutUpdate
 
         Try
             Application.DoEvents()
-            dblUptime = Environment.TickCount
+            ' The tick count is an unsigned 32-bit count of milliseconds that .NET hands over as
+            ' signed, so after about 24.9 days it is read back as unsigned.
+            dblUptime = Environment.TickCount And &HFFFFFFFFL
 
             ' Mod always leaves a remainder below the divisor, so each of these loops runs its
             ' body once.
@@ -335,8 +343,7 @@ Public Class frmAboutUpdate
     End Sub
 
     ''' <summary>
-    ''' btnSysInfo also has DialogResult OK in the designer, so when the form is shown modally it
-    ''' closes after launching msinfo32.
+    ''' btnSysInfo has no DialogResult, so a modal dialog stays open after launching msinfo32.
     ''' </summary>
     Private Sub btnSysInfo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSysInfo.Click
         Dim NewShell As Boolean = True

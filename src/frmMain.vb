@@ -172,10 +172,11 @@ Friend Class frmMain
 
 		' Update speed meter
 		Dim intCpuLoad As Integer
-		If GetCPUNumberOfCPUs() >= 1 Then
+		Dim arrCpuLoad() As Integer = GetCPULoadPercentage()
+		If GetCPUNumberOfCPUs() >= 1 AndAlso arrCpuLoad IsNot Nothing Then
 			' Only the first Win32_Processor instance's load is shown. This runs a fresh WMI
 			' query on every tick.
-			intCpuLoad = GetCPULoadPercentage()(0)
+			intCpuLoad = arrCpuLoad(0)
 			lblSpeed.Text = " " & intCpuLoad & "%"
 			mtrSpeed.Height = (100 - intCpuLoad) / 100 * 185
 		End If
@@ -234,17 +235,19 @@ Friend Class frmMain
 
 			' Connect to classes containing the information we need
 			Dim objCpu As New SelectQuery("Win32_Processor")
-			Dim searcher As New ManagementObjectSearcher(objCpu)
-			arrPercent = Nothing
-			For Each Info In searcher.Get()
-				Application.DoEvents()
-				' The array grows by one element per processor instance. If there are no
-				' instances it stays Nothing, and Nothing is returned.
-				ReDim Preserve arrPercent(intTmp)
-				arrPercent(intTmp) = CInt(Info("LoadPercentage"))
-				intTmp += 1
-			Next
-			searcher.Dispose()
+			Using searcher As New ManagementObjectSearcher(objCpu), results As ManagementObjectCollection = searcher.Get()
+				arrPercent = Nothing
+				For Each Info In results
+					Using Info
+						Application.DoEvents()
+						' The array grows by one element per processor instance. If there are no
+						' instances it stays Nothing, and Nothing is returned.
+						ReDim Preserve arrPercent(intTmp)
+						arrPercent(intTmp) = CInt(Info("LoadPercentage"))
+						intTmp += 1
+					End Using
+				Next
+			End Using
 			If Not arrPercent Is Nothing Then
 				Return arrPercent
 			Else
@@ -325,17 +328,17 @@ Friend Class frmMain
 					dblDisplayNumber = CDbl(dblHertz / 1000000000.0R)
 					' Display string, two places after decimal
 					Return FormatNumber(dblDisplayNumber, 2) & " GHz"
-				Case 1048576.0R To 1073741823.0R
+				Case 1000000.0R To 1000000000.0R
 					' Convert Hertz to Megahertz, display in MHz
 					dblDisplayNumber = CDbl(dblHertz / 1000000.0R)
 					' Display string, two places after decimal
 					Return FormatNumber(dblDisplayNumber, 2) & " MHz"
-				Case 1024.0R To 1048575.0R
+				Case 1000.0R To 1000000.0R
 					' Convert Hertz to Kilohertz, display in KHz
 					dblDisplayNumber = CDbl(dblHertz / 1000.0R)
 					' Display string, two places after decimal
 					Return FormatNumber(dblDisplayNumber, 2) & " KHz"
-				Case 0.0R To 1023.0R
+				Case 0.0R To 1000.0R
 					' Display string in hertz
 					dblDisplayNumber = dblHertz
 					Return FormatNumber(dblDisplayNumber, 0) & " Hz"

@@ -91,21 +91,28 @@ Public Class AboutTests
     End Sub
 
     <Fact>
-    Public Sub SystemInformationButtonRunsMsinfo32AndClosesTheDialog()
+    Public Sub SystemInformationButtonRunsMsinfo32AndTheDialogStays()
         Dim args = Recorder("msinfo32.exe")
         Dim about = LanteRio.My.MyProject.Forms.frmAboutUpdate
-        AddHandler about.Shown, Sub() about.BeginInvoke(Sub() about.btnSysInfo.PerformClick())
-        Assert.Equal(DialogResult.OK, about.ShowDialog())
+        Dim result = DialogResult.OK
+        AddHandler about.Shown, Sub() about.BeginInvoke(Sub()
+                                                            about.btnSysInfo.PerformClick()
+                                                            result = about.DialogResult
+                                                            about.Close()
+                                                        End Sub)
+        about.ShowDialog()
+        Assert.Equal(DialogResult.None, result)
         Assert.Equal("", WaitForFile(args))
     End Sub
 
-    ' Hours show only beside days; minutes and seconds always take two digits.
+    ' Hours show only beside days; minutes and seconds always take two digits. The tick count
+    ' counts up to 49.7 days unsigned; .ci/run runs this again with the clock 25 days on.
     <Fact>
     Public Sub UptimeFollowsItsFormatRules()
         Using about As New frmAboutUpdate
-            Dim before = TimeSpan.FromMilliseconds(Environment.TickCount)
+            Dim before = TimeSpan.FromMilliseconds(Environment.TickCount And &HFFFFFFFFL)
             Dim uptime = CStr(CallPrivate(about, "GetOSUptime"))
-            Dim after = TimeSpan.FromMilliseconds(Environment.TickCount)
+            Dim after = TimeSpan.FromMilliseconds(Environment.TickCount And &HFFFFFFFFL)
             Assert.Contains(uptime, {Expected(before), Expected(after)})
         End Using
     End Sub

@@ -172,11 +172,30 @@ Public Class MainFormTests
         End Try
     End Sub
 
+    ' WMI that finds no processor leaves the load meter as it was, and the timer goes on.
+    <Fact>
+    Public Sub CpuLoadMeterStaysWhenWmiFindsNoProcessor()
+        Dim cpuinfo = Path.GetTempFileName()
+        Dim form = ShowMainForm()
+        Try
+            Raise(form.tmrUpdate, "OnTick", EventArgs.Empty)
+            Dim load = form.lblSpeed.Text
+            Environment.SetEnvironmentVariable("LANTERIO_CPUINFO", cpuinfo)
+            Raise(form.tmrUpdate, "OnTick", EventArgs.Empty)
+            Assert.Equal(load, form.lblSpeed.Text)
+            Assert.Equal(MeterHeight(Percent(load)), form.mtrSpeed.Height)
+        Finally
+            Environment.SetEnvironmentVariable("LANTERIO_CPUINFO", Nothing)
+            form.Dispose()
+            File.Delete(cpuinfo)
+        End Try
+    End Sub
+
     <Theory>
     <InlineData(0.0, "0 Hz")>
-    <InlineData(1023.0, "1,023 Hz")>
-    <InlineData(1024.0, "1.02 KHz")>
-    <InlineData(1048576.0, "1.05 MHz")>
+    <InlineData(999.0, "999 Hz")>
+    <InlineData(1000.0, "1.00 KHz")>
+    <InlineData(1000000.0, "1.00 MHz")>
     <InlineData(2600000000.0, "2.60 GHz")>
     <InlineData(-1.0, "")>
     Public Sub FormatHertzPicksItsUnit(ByVal value As Double, ByVal expected As String)

@@ -1,6 +1,7 @@
 ' Stand-in for System.Management's WMI queries, a Windows service that Mono does not implement.
 ' It answers Win32_Processor alone, with one instance per physical processor package, read anew
-' from this machine's /proc/cpuinfo, /proc/stat and /sys on each query.
+' from this machine's /proc/cpuinfo, /proc/stat and /sys on each query. LANTERIO_CPUINFO names
+' another file in /proc/cpuinfo's format.
 Namespace System.Management
 
     Public Class SelectQuery
@@ -11,7 +12,10 @@ Namespace System.Management
         End Sub
     End Class
 
+    ' The stand-in's objects and collections hold nothing to release: Dispose does nothing.
     Public Class ManagementObject
+        Implements IDisposable
+
         Friend ReadOnly Properties As New Dictionary(Of String, Object)
 
         Default Public ReadOnly Property Item(ByVal propertyName As String) As Object
@@ -19,13 +23,20 @@ Namespace System.Management
                 Return Properties(propertyName)
             End Get
         End Property
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
     End Class
 
     Public Class ManagementObjectCollection
         Inherits ReadOnlyCollection(Of ManagementObject)
+        Implements IDisposable
 
         Friend Sub New(ByVal objects As IList(Of ManagementObject))
             MyBase.New(objects)
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
     End Class
 
@@ -56,7 +67,7 @@ Namespace System.Management
             ' The fields of each package's first processor, and the names (cpuN) of its processors.
             Dim packages As New Dictionary(Of String, Dictionary(Of String, String))
             Dim processors As New Dictionary(Of String, List(Of String))
-            For Each block In File.ReadAllText("/proc/cpuinfo").Split({vbLf & vbLf}, StringSplitOptions.RemoveEmptyEntries)
+            For Each block In File.ReadAllText(If(Environment.GetEnvironmentVariable("LANTERIO_CPUINFO"), "/proc/cpuinfo")).Split({vbLf & vbLf}, StringSplitOptions.RemoveEmptyEntries)
                 Dim fields As New Dictionary(Of String, String)
                 For Each line In block.Split(CChar(vbLf))
                     Dim colon = line.IndexOf(":"c)
