@@ -100,12 +100,11 @@ Friend Class frmMain
 		mullAvailPage = memoryInfo.ullAvailPageFile
 
 		' Compute percentages
-		mintPercentFree = Round(Round(mullAvailRAM / mullTotalRAM * 100))
+		mintPercentFree = Round(mullAvailRAM / mullTotalRAM * 100)
 		' This is the percentage of the page file in use. For example, 8 GB total with 6 GB
 		' available gives 25.
-		mintPercentUsedPage = Round(Round((mullTotalPage - mullAvailPage) / mullTotalPage * 100))
-		' Convert decimal to integer
-		mintPercentUsed = Convert.ToInt32(Round(CDec(100 - mintPercentFree)))
+		mintPercentUsedPage = Round((mullTotalPage - mullAvailPage) / mullTotalPage * 100)
+		mintPercentUsed = 100 - mintPercentFree
 		mintLastPcent = mintPercentFree
 
 		txtTotal.Text = FormatBytes(mullTotalRAM)
@@ -287,20 +286,20 @@ Friend Class frmMain
 			Select Case ullBytes
 				Case Is >= 1073741824UL
 					' >= 1 GB, display in GB
-					dblBytes = CDbl(ullBytes / 1073741824.0R)
+					dblBytes = ullBytes / 1073741824.0R
 					' Display string, two places after decimal
 					Return FormatNumber(dblBytes, 2) & " GB"
 				Case 1048576 To 1073741823
 					' >= 1 MB and < 1 GB, display in MB
-					dblBytes = CDbl(ullBytes / 1048576.0R)
+					dblBytes = ullBytes / 1048576.0R
 					Return FormatNumber(dblBytes, 0) & " MB"
 				Case 1024 To 1048575
 					' >= 1 KB and < 1 MB, display in KB
-					dblBytes = CDbl(ullBytes / 1024.0R)
+					dblBytes = ullBytes / 1024.0R
 					Return FormatNumber(dblBytes, 0) & " KB"
 				Case 0 To 1023
 					' bytes
-					dblBytes = CDbl(ullBytes)
+					dblBytes = ullBytes
 					Return FormatNumber(dblBytes, 0) & " bytes"
 				Case Else
 					Return ""
@@ -325,17 +324,17 @@ Friend Class frmMain
 			Select Case dblHertz
 				Case Is >= 1000000000.0R
 					' Convert Hertz to Gigahertz, display in GHz
-					dblDisplayNumber = CDbl(dblHertz / 1000000000.0R)
+					dblDisplayNumber = dblHertz / 1000000000.0R
 					' Display string, two places after decimal
 					Return FormatNumber(dblDisplayNumber, 2) & " GHz"
 				Case 1000000.0R To 1000000000.0R
 					' Convert Hertz to Megahertz, display in MHz
-					dblDisplayNumber = CDbl(dblHertz / 1000000.0R)
+					dblDisplayNumber = dblHertz / 1000000.0R
 					' Display string, two places after decimal
 					Return FormatNumber(dblDisplayNumber, 2) & " MHz"
 				Case 1000.0R To 1000000.0R
 					' Convert Hertz to Kilohertz, display in KHz
-					dblDisplayNumber = CDbl(dblHertz / 1000.0R)
+					dblDisplayNumber = dblHertz / 1000.0R
 					' Display string, two places after decimal
 					Return FormatNumber(dblDisplayNumber, 2) & " KHz"
 				Case 0.0R To 1000.0R
