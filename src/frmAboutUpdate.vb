@@ -62,8 +62,8 @@ Public Class frmAboutUpdate
             lblProductVersion.Text = "Version " & My.Computer.Info.OSVersion & " Build " & Environment.OSVersion.Version.Build.ToString
             ' ServicePack is an empty string when none is installed, so the suffix is added only
             ' when there is text.
-            If Not Environment.OSVersion.ServicePack.ToString = "" Then
-                lblProductVersion.Text = lblProductVersion.Text & " " & Environment.OSVersion.ServicePack.ToString
+            If Not Environment.OSVersion.ServicePack = "" Then
+                lblProductVersion.Text = lblProductVersion.Text & " " & Environment.OSVersion.ServicePack
             End If
 
             lblFramework.Text = "NET Framework Version " & Me.GetFrameworkShortVersion
@@ -72,7 +72,7 @@ Public Class frmAboutUpdate
             End If
 
         Catch ex As Exception
-            MessageBox.Show(ex.Message.ToString, My.Application.Info.Title, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.Message, My.Application.Info.Title, MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
         End Try
     End Sub
@@ -346,7 +346,6 @@ Public Class frmAboutUpdate
     ''' btnSysInfo has no DialogResult, so a modal dialog stays open after launching msinfo32.
     ''' </summary>
     Private Sub btnSysInfo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSysInfo.Click
-        Dim NewShell As Boolean = True
         Try
             Dim psi As New ProcessStartInfo("msinfo32.exe")
             psi.WindowStyle = ProcessWindowStyle.Normal

@@ -186,8 +186,6 @@ Friend Class frmMain
 
 	Private Sub GetCPUInfo()
 
-		Dim strData As String = ""
-
 		Try
 			' Connect to classes containing the information we need
 			Dim objCpu As New SelectQuery("Win32_Processor")
