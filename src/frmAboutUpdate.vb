@@ -106,7 +106,7 @@ Public Class frmAboutUpdate
         End If
     End Sub
 
-    Private Sub llbSuport_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles llbSupport.LinkClicked
+    Private Sub llbSupport_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles llbSupport.LinkClicked
         Try
             ' Opening the mailto URI depends on the shell having a mail handler registered.
             Dim psi As New ProcessStartInfo("mailto:support@vendor.example")
@@ -241,11 +241,11 @@ Public Class frmAboutUpdate
         'Usage: UpTime = GetOSUptime
         'Returns: Hours:Minutes:Seconds  or Days:Hours:Minutes:Seconds
 
-        Dim dblDays As Int32
-        Dim dblHours As Int32
-        Dim dblMinutes As Int32
-        Dim dblSeconds As Int32
-        Dim dblUptime As Int64
+        Dim intDays As Int32
+        Dim intHours As Int32
+        Dim intMinutes As Int32
+        Dim intSeconds As Int32
+        Dim lngUptime As Int64
         Dim days As String = ""
         Dim Hours As String = ""
         Dim minutes As String = ""
@@ -255,7 +255,7 @@ Public Class frmAboutUpdate
             Application.DoEvents()
             ' The tick count is an unsigned 32-bit count of milliseconds that .NET hands over as
             ' signed, so after about 24.9 days it is read back as unsigned.
-            dblUptime = Environment.TickCount And &HFFFFFFFFL
+            lngUptime = Environment.TickCount And &HFFFFFFFFL
 
             ' Mod always leaves a remainder below the divisor, so each of these loops runs its
             ' body once.
@@ -263,57 +263,57 @@ Public Class frmAboutUpdate
                 ' The "/" operator divides as floating point and Int floors it. Example: 131136000
                 ' ms gives 1 day, leaving 44736000; then 12 h leaves 1536000; then 25 min leaves
                 ' 36000; then 36 s. The result is " 1:12:25:36".
-                dblDays = Int(dblUptime / 86400000)
-                dblUptime = dblUptime Mod 86400000
-            Loop Until dblUptime <= 86400000
+                intDays = Int(lngUptime / 86400000)
+                lngUptime = lngUptime Mod 86400000
+            Loop Until lngUptime <= 86400000
             Do
-                dblHours = Int(dblUptime / 3600000)
-                dblUptime = dblUptime Mod 3600000
-            Loop Until dblUptime <= 3600000
+                intHours = Int(lngUptime / 3600000)
+                lngUptime = lngUptime Mod 3600000
+            Loop Until lngUptime <= 3600000
             Do
-                dblMinutes = Int(dblUptime / 60000)
-                dblUptime = dblUptime Mod 60000
-            Loop Until dblUptime <= 60000
+                intMinutes = Int(lngUptime / 60000)
+                lngUptime = lngUptime Mod 60000
+            Loop Until lngUptime <= 60000
 
             Do
-                dblSeconds = Int(dblUptime / 1000)
-                dblUptime = dblUptime Mod 1000
-            Loop Until dblUptime <= 1000
+                intSeconds = Int(lngUptime / 1000)
+                lngUptime = lngUptime Mod 1000
+            Loop Until lngUptime <= 1000
 
             ' One-digit days are padded with a leading space. A count of three or more digits
             ' matches no branch and leaves the days part empty.
-            If dblDays = 0 Then
+            If intDays = 0 Then
                 days = ""
-            ElseIf Trim(dblDays).Length = 1 Then
-                days = " " & Trim(dblDays) & ":"
-            ElseIf Trim(dblDays).Length = 2 Then
-                days = Trim(dblDays) & ":"
+            ElseIf Trim(intDays).Length = 1 Then
+                days = " " & Trim(intDays) & ":"
+            ElseIf Trim(intDays).Length = 2 Then
+                days = Trim(intDays) & ":"
             End If
 
             ' Hours are dropped only when days are also zero, so an uptime under an hour prints as
             ' "MM:SS", for example "05:09".
-            If dblHours = 0 And dblDays = 0 Then
+            If intHours = 0 And intDays = 0 Then
                 Hours = ""
-            ElseIf Trim(dblHours).Length = 1 Then
-                Hours = "0" & Trim(dblHours) & ":"
-            ElseIf Trim(dblHours).Length = 2 Then
-                Hours = Trim(dblHours) & ":"
+            ElseIf Trim(intHours).Length = 1 Then
+                Hours = "0" & Trim(intHours) & ":"
+            ElseIf Trim(intHours).Length = 2 Then
+                Hours = Trim(intHours) & ":"
             End If
 
-            If dblMinutes = 0 Then
+            If intMinutes = 0 Then
                 minutes = "00" & ":"
-            ElseIf Trim(dblMinutes).Length = 1 Then
-                minutes = "0" & Trim(dblMinutes) & ":"
-            ElseIf Trim(dblMinutes).Length = 2 Then
-                minutes = Trim(dblMinutes) & ":"
+            ElseIf Trim(intMinutes).Length = 1 Then
+                minutes = "0" & Trim(intMinutes) & ":"
+            ElseIf Trim(intMinutes).Length = 2 Then
+                minutes = Trim(intMinutes) & ":"
             End If
 
-            If dblSeconds = 0 Then
+            If intSeconds = 0 Then
                 seconds = "00"
-            ElseIf Trim(dblSeconds).Length = 1 Then
-                seconds = "0" & Trim(dblSeconds)
-            ElseIf Trim(dblSeconds).Length = 2 Then
-                seconds = Trim(dblSeconds)
+            ElseIf Trim(intSeconds).Length = 1 Then
+                seconds = "0" & Trim(intSeconds)
+            ElseIf Trim(intSeconds).Length = 2 Then
+                seconds = Trim(intSeconds)
             End If
             Return days & Hours & minutes & seconds
         Catch ex As Exception
